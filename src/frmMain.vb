@@ -208,7 +208,9 @@ Public Class frmMain
         Me.FormBorderStyle = Windows.Forms.FormBorderStyle.None
         Me.TopMost = True
         txtCaption.Dock = DockStyle.Fill
+    End Sub
 
+    Private Sub frmMain_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Shown
         monitorDMBThread = New Thread(AddressOf monitorDMBSub)
         monitorDMBThread.Priority = ThreadPriority.Lowest
         monitorDMBThread.Start()
