@@ -201,7 +201,7 @@ Public Class frmMain
         While monitorDMBThread.ThreadState = ThreadState.Running OrElse inactiveMonitorThread.ThreadState = ThreadState.Running
             Application.DoEvents()
         End While
-
+        niTrayIcon.Dispose()
     End Sub
 
     Private Sub frmMain_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
