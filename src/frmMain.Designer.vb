@@ -25,6 +25,7 @@ Partial Class frmMain
         Me.niTrayIcon = New System.Windows.Forms.NotifyIcon(Me.components)
         Me.cmsMenu = New System.Windows.Forms.ContextMenuStrip(Me.components)
         Me.mStartDMB = New System.Windows.Forms.ToolStripMenuItem()
+        Me.mDebug = New System.Windows.Forms.ToolStripMenuItem()
         Me.ToolStripMenuItem1 = New System.Windows.Forms.ToolStripSeparator()
         Me.mExit = New System.Windows.Forms.ToolStripMenuItem()
         Me.cmsMenu.SuspendLayout()
@@ -55,7 +56,7 @@ Partial Class frmMain
         '
         'cmsMenu
         '
-        Me.cmsMenu.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.mStartDMB, Me.ToolStripMenuItem1, Me.mExit})
+        Me.cmsMenu.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.mStartDMB, Me.mDebug, Me.ToolStripMenuItem1, Me.mExit})
         Me.cmsMenu.Name = "cmsMenu"
         Me.cmsMenu.Size = New System.Drawing.Size(210, 54)
         '
@@ -64,6 +65,12 @@ Partial Class frmMain
         Me.mStartDMB.Name = "mStartDMB"
         Me.mStartDMB.Size = New System.Drawing.Size(209, 22)
         Me.mStartDMB.Text = "Start DHTML Menu Builder"
+        '
+        'mDebug
+        '
+        Me.mDebug.Name = "mDebug"
+        Me.mDebug.Size = New System.Drawing.Size(209, 22)
+        Me.mDebug.Text = "Debug Console"
         '
         'ToolStripMenuItem1
         '
@@ -103,6 +110,7 @@ Partial Class frmMain
     Friend WithEvents niTrayIcon As System.Windows.Forms.NotifyIcon
     Friend WithEvents cmsMenu As System.Windows.Forms.ContextMenuStrip
     Friend WithEvents mStartDMB As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mDebug As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents ToolStripMenuItem1 As System.Windows.Forms.ToolStripSeparator
     Friend WithEvents mExit As System.Windows.Forms.ToolStripMenuItem
 

@@ -311,6 +311,10 @@ Public Class frmMain
         StartDHTMLMenuBuilder()
     End Sub
     Private debugWin As frmDebug
+    Private Sub mDebug_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mDebug.Click
+        If debugWin Is Nothing OrElse debugWin.IsDisposed Then debugWin = New frmDebug
+        debugWin.Show()
+    End Sub
     Private Sub mExit_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mExit.Click
         CloseApp()
     End Sub

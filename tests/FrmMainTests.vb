@@ -131,6 +131,22 @@ Public Class FrmMainTests
         Next
     End Sub
 
+    <Fact>
+    Public Sub DebugConsoleListsHostWindowsAndMarksTheirCaptionBoxes()
+        Dim lowBox As String = "44|40|ThunderRT6TextBox|130|500|430|520|1|1|"
+        Dim other As String = "60|0|Notepad|0|0|50|50|1|1|notes"
+        WriteTable(Host, CaptionBox, lowBox, "50|0|ThunderRT6FormDC|0|0|90|90|1|1|Other - DHTML Menu Builder", other)
+        StartForm()
+        OnUi(Sub() form.mDebug.PerformClick())
+        Dim console As frmDebug = CType(form.Invoke(New Func(Of frmDebug)(Function() Application.OpenForms.OfType(Of frmDebug)().Single())), frmDebug)
+        Assert.True(WaitFor(Function() console.lvWindows.Items.Count = 2))
+
+        WriteTable(Host, CaptionBox, lowBox, other)
+        Assert.True(WaitFor(Function() console.lvWindows.Items.Count = 1))
+        OnUi(Sub() console.lvWindows.Items("40").Selected = True)
+        Assert.True(WaitFor(Function() console.lbTextBoxes.Items.Cast(Of String)().SequenceEqual({"• 43: (30,180)-(300,40)", "44: (30,300)-(300,20)"})))
+    End Sub
+
     ''' <summary>
     ''' Runs the program itself, as a user starts it; the second start ends at once, and the first
     ''' ends by itself, with no error, after more than 10 seconds without the host tool.
