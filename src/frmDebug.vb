@@ -33,61 +33,70 @@ Public Class frmDebug
             ' controls.
             If cancelMonitorDMBThread Then Exit While
 
-            lvWindows.SuspendLayout()
+            ' Under Mono the controls are not thread-safe, so the list is changed on the UI thread.
+            Try
+                Me.Invoke(New MethodInvoker(AddressOf RefreshWindows))
+            Catch ex As Exception
 
-            Dim moreWindowsToRemove As Boolean
-            Dim previouslySelectedItem As ListViewItem = Nothing
-            If lvWindows.SelectedItems.Count > 0 Then previouslySelectedItem = lvWindows.SelectedItems(0)
+            End Try
+        End While
+    End Sub
 
-            'we start with the original list of wndidows so 
-            'clear all the window handle.  
+    Private Sub RefreshWindows()
+        lvWindows.SuspendLayout()
+
+        Dim moreWindowsToRemove As Boolean
+        Dim previouslySelectedItem As ListViewItem = Nothing
+        If lvWindows.SelectedItems.Count > 0 Then previouslySelectedItem = lvWindows.SelectedItems(0)
+
+        'we start with the original list of wndidows so 
+        'clear all the window handle.  
+        For Each li As ListViewItem In lvWindows.Items
+            ' Blanking every handle marks all rows stale; rows whose window is found below get
+            ' their handle back, and the rest are removed afterwards.
+            li.SubItems(chWhnd.Index).Text = ""
+        Next
+
+        'get all current windows and put title and window handle into listview
+        api.GetWindowHandles()
+        For x As Integer = 1 To UBound(api.MainWindowHandles)
+            Dim title As String = api.GetTitle(api.MainWindowHandles(x))
+            If title.EndsWith(dmbTitle) Then
+                Dim whnd As String = api.MainWindowHandles(x).ToString
+                ' Rows are keyed by handle text, so a retitled window is updated in place, not
+                ' added twice.
+                If lvWindows.Items.ContainsKey(whnd) Then
+                    lvWindows.Items(whnd).Text = title
+                    lvWindows.Items(whnd).SubItems(chWhnd.Index).Text = whnd
+                Else
+                    lvWindows.Items.Add(whnd, title, 0).SubItems.Add(whnd)
+                End If
+            End If
+        Next
+
+        'Do a loop block because While gives a compile warning.
+        Do
+            ' Removing inside For Each would break the enumeration, so each pass removes one
+            ' blank row and restarts; moreWindowsToRemove stays True only when a pass finds
+            ' none.
+            moreWindowsToRemove = True
+            'at this point items that are not open windows.
+            'these are items that have not had a whnd restored.
             For Each li As ListViewItem In lvWindows.Items
-                ' Blanking every handle marks all rows stale; rows whose window is found below get
-                ' their handle back, and the rest are removed afterwards.
-                li.SubItems(chWhnd.Index).Text = ""
-            Next
-
-            'get all current windows and put title and window handle into listview
-            api.GetWindowHandles()
-            For x As Integer = 1 To UBound(api.MainWindowHandles)
-                Dim title As String = api.GetTitle(api.MainWindowHandles(x))
-                If title.EndsWith(dmbTitle) Then
-                    Dim whnd As String = api.MainWindowHandles(x).ToString
-                    ' Rows are keyed by handle text, so a retitled window is updated in place, not
-                    ' added twice.
-                    If lvWindows.Items.ContainsKey(whnd) Then
-                        lvWindows.Items(whnd).Text = title
-                        lvWindows.Items(whnd).SubItems(chWhnd.Index).Text = whnd
-                    Else
-                        lvWindows.Items.Add(whnd, title, 0).SubItems.Add(whnd)
-                    End If
+                If li.SubItems(chWhnd.Index).Text = "" Then
+                    lvWindows.Items.Remove(li)
+                    moreWindowsToRemove = False
+                    Exit For
                 End If
             Next
+        Loop Until moreWindowsToRemove
 
-            'Do a loop block because While gives a compile warning.
-            Do
-                ' Removing inside For Each would break the enumeration, so each pass removes one
-                ' blank row and restarts; moreWindowsToRemove stays True only when a pass finds
-                ' none.
-                moreWindowsToRemove = True
-                'at this point items that are not open windows.
-                'these are items that have not had a whnd restored.
-                For Each li As ListViewItem In lvWindows.Items
-                    If li.SubItems(chWhnd.Index).Text = "" Then
-                        lvWindows.Items.Remove(li)
-                        moreWindowsToRemove = False
-                        Exit For
-                    End If
-                Next
-            Loop Until moreWindowsToRemove
+        ' A removed row still has a blank handle, so a selection whose window closed is
+        ' skipped.
+        If Not previouslySelectedItem Is Nothing AndAlso previouslySelectedItem.SubItems(chWhnd.Index).Text <> "" Then GetTextBoxes(CInt(previouslySelectedItem.SubItems(chWhnd.Index).Text))
 
-            ' A removed row still has a blank handle, so a selection whose window closed is
-            ' skipped.
-            If Not previouslySelectedItem Is Nothing AndAlso previouslySelectedItem.SubItems(chWhnd.Index).Text <> "" Then GetTextBoxes(CInt(previouslySelectedItem.SubItems(chWhnd.Index).Text))
-
-            lvWindows.AutoResizeColumns(ColumnHeaderAutoResizeStyle.HeaderSize)
-            lvWindows.ResumeLayout()
-        End While
+        lvWindows.AutoResizeColumns(ColumnHeaderAutoResizeStyle.HeaderSize)
+        lvWindows.ResumeLayout()
     End Sub
 
     Private Sub GetTextBoxes(ByVal parentWhnd As Integer)
