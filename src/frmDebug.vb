@@ -10,7 +10,7 @@ Public Class frmDebug
     Private Sub frmDebug_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         cancelMonitorDMBThread = True
         'wait for thread to terminate gracefully.
-        While monitorDMBThread.ThreadState = ThreadState.Running
+        While monitorDMBThread.IsAlive
             Application.DoEvents()
         End While
     End Sub

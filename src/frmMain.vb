@@ -101,9 +101,12 @@ Public Class frmMain
         Return dmbTxtHwnd
     End Function
     Private Sub SetDMBCaptionText()
-        GetDMBStatus()
-        If DMBIsInFront = False Then Exit Sub
-        SetCaptionText(GetDMBWindowHwnd, txtCaption.Text)
+        ' The monitor thread runs GetDMBStatus too, over the same api lists and handles.
+        SyncLock api
+            GetDMBStatus()
+            If DMBIsInFront = False Then Exit Sub
+            SetCaptionText(GetDMBWindowHwnd, txtCaption.Text)
+        End SyncLock
     End Sub
     ''' <summary>
     ''' Copies only on a difference. Setting Text raises TextChanged, which writes back to the tool.
@@ -138,6 +141,7 @@ Public Class frmMain
     ''' <summary>
     ''' Decodes "&amp;#digits;". Any non-digit before the ";" leaves that "&amp;#" as text. For
     ''' example, "a&amp;#1488;b" becomes "a", ChrW(1488), "b". "&amp;#;" becomes character 0.
+    ''' A code above 65535, which Unicode2HTML never writes, stays as text too.
     ''' Afterwards "&lt;br&gt;" and "&lt;BR&gt;" become line breaks, while other casings stay.
     ''' </summary>
     Private Function HTML2Unicode(ByVal txt As String) As String
@@ -154,7 +158,7 @@ Public Class frmMain
                         Exit For
                     End If
                 Next
-                If ee > 0 Then
+                If ee > 0 AndAlso Val(Mid(txt, n + 2, ee - n - 2)) <= 65535 Then
                     ' A digit run beyond Integer range makes CInt throw, and codes above 65535
                     ' make ChrW throw.
                     Dim code As Integer = CInt(Abs(Val(Mid(txt, n + 2, ee - n - 2))))
@@ -241,7 +245,9 @@ Public Class frmMain
     ''' </summary>
     Private Sub monitorDMBSub()
         Do While cancelThreads = False
-            GetDMBStatus()
+            SyncLock api
+                GetDMBStatus()
+            End SyncLock
             Try
                 Me.Invoke(New SetStateDel(AddressOf SetState))
             Catch ex As Exception
@@ -284,21 +290,22 @@ Public Class frmMain
     End Sub
 
     ''' <summary>
-    ''' A missing key anywhere in the chain throws inside the Try and shows the message. InstallPath
+    ''' A missing key or InstallPath value throws inside the Try and shows the message. InstallPath
     ''' is joined to "DMB.exe" without adding a separator.
     ''' </summary>
     Private Sub StartDHTMLMenuBuilder()
         If DMBIsActive = False Then
             Dim tmpKey As RegistryKey
+            Dim dmbPath As String
 
             Try
-                tmpKey = Registry.CurrentUser.OpenSubKey("Software").OpenSubKey("VB and VBA Program Settings").OpenSubKey("DMB").OpenSubKey("RegInfo")
+                tmpKey = Registry.CurrentUser.OpenSubKey("Software\VB and VBA Program Settings\DMB\RegInfo")
+                dmbPath = String.Format("{0}DMB.exe", tmpKey.GetValue("InstallPath").ToString)
+                tmpKey.Close()
             Catch
                 MsgBox("An error has occured trying to launch DHTML Menu Builder", MsgBoxStyle.Critical, "Unable to locate DHTML Menu Builder")
                 Exit Sub
             End Try
-
-            Dim dmbPath As String = String.Format("{0}DMB.exe", tmpKey.GetValue("InstallPath").ToString)
 
             Dim p As System.Diagnostics.Process = New System.Diagnostics.Process()
             p.StartInfo = New System.Diagnostics.ProcessStartInfo(dmbPath)

@@ -80,9 +80,9 @@ Public Class FrmMainTests
 
     <Fact>
     Public Sub ShowsTheCaptionTextDecoded()
-        WriteTable(Host, CaptionBox & "a&#1488;b&#233;c&#1x;<BR>d<br>e<Br>")
+        WriteTable(Host, CaptionBox & "a&#1488;b&#233;c&#1x;&#70000;<BR>d<br>e<Br>")
         StartForm()
-        Assert.True(WaitFor(Function() form.txtCaption.Text = "aאbéc&#1x;" & vbCrLf & "d" & vbCrLf & "e<Br>"))
+        Assert.True(WaitFor(Function() form.txtCaption.Text = "aאbéc&#1x;&#70000;" & vbCrLf & "d" & vbCrLf & "e<Br>"))
     End Sub
 
     <Fact>
@@ -112,9 +112,15 @@ Public Class FrmMainTests
     <Fact>
     Public Sub StartFromTheTrayRunsTheHostTool()
         Dim stubs As String = IO.Path.GetFullPath(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../stubs/"))
-        Registry.CurrentUser.CreateSubKey("Software\VB and VBA Program Settings\DMB\RegInfo").SetValue("InstallPath", stubs)
+        Dim regInfo As RegistryKey = Registry.CurrentUser.CreateSubKey("Software\VB and VBA Program Settings\DMB\RegInfo")
+        regInfo.DeleteValue("InstallPath", False)
         StartForm()
         Assert.True(WaitFor(Function() form.mStartDMB.Enabled))
+        form.BeginInvoke(New Action(Sub() form.mStartDMB.PerformClick()))
+        Assert.True(WaitFor(Function() Application.OpenForms.Cast(Of Form)().Any(Function(f) f.Text = "Unable to locate DHTML Menu Builder")))
+        OnUi(Sub() Application.OpenForms.Cast(Of Form)().Last().Close())
+
+        regInfo.SetValue("InstallPath", stubs)
         OnUi(Sub() form.mStartDMB.PerformClick())
         Assert.True(WaitFor(Function() form.niTrayIcon.Text = "DHTML Menu Builder is running" AndAlso Not form.mStartDMB.Enabled))
     End Sub
