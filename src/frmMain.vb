@@ -20,7 +20,7 @@ Public Class frmMain
     Private Const WM_GETTEXTLENGTH As Integer = &HE
     Private Const WM_SETTEXT As Integer = &HC
     Private DMBIsActive As Boolean
-    Private DMBIsInFront As Boolean
+    Private DMBCaptionIsEnabled As Boolean
     Private api As New Win32API
     Private dmbWinHwnd As Integer
     Private Declare Ansi Function GetForegroundWindow Lib "user32" () As Int32
@@ -63,13 +63,12 @@ Public Class frmMain
                 GetDMBCaptionTextBoxHwnd()
             End If
             DMBIsActive = True
-            ' This flag holds the caption box's enabled state, not the window order.
-            DMBIsInFront = api.IsEnabled(dmbTxtHwnd)
+            DMBCaptionIsEnabled = api.IsEnabled(dmbTxtHwnd)
         Else
             dmbWinHwnd = 0
             dmbTxtHwnd = 0
             DMBIsActive = False
-            DMBIsInFront = False
+            DMBCaptionIsEnabled = False
         End If
     End Sub
 
@@ -104,7 +103,7 @@ Public Class frmMain
         ' The monitor thread runs GetDMBStatus too, over the same api lists and handles.
         SyncLock api
             GetDMBStatus()
-            If DMBIsInFront = False Then Exit Sub
+            If DMBCaptionIsEnabled = False Then Exit Sub
             SetCaptionText(GetDMBWindowHwnd, txtCaption.Text)
         End SyncLock
     End Sub
@@ -266,7 +265,7 @@ Public Class frmMain
             Me.Size = New Size(rect.Right - rect.Left, rect.Bottom - rect.Top)
             Me.Location = New Point(rect.Left, rect.Top)
             Me.Visible = (GetForegroundWindow = dmbWinHwnd) Or (GetForegroundWindow = Me.Handle.ToInt32)
-            If DMBIsInFront Then
+            If DMBCaptionIsEnabled Then
                 GetDMBCaptionText()
                 txtCaption.Enabled = True
             End If
