@@ -110,13 +110,13 @@ Public Class frmMain
     ''' <summary>
     ''' Copies only on a difference. Setting Text raises TextChanged, which writes back to the tool.
     ''' </summary>
-    Private Function GetDMBCaptionText() As Integer
+    Private Sub GetDMBCaptionText()
         Dim s As String = GetCaptionText(GetDMBWindowHwnd)
         If s <> txtCaption.Text Then
             txtCaption.Text = s
         End If
 
-    End Function
+    End Sub
     Private Sub SetCaptionText(ByVal lh As Integer, ByVal txt As String)
         ' Encoding must come first; the ANSI send carries single bytes only.
         txt = Unicode2HTML(txt)
