@@ -79,16 +79,16 @@ Public Class frmMain
     ''' </summary>
     Private Function GetDMBCaptionTextBoxHwnd() As Integer
         If dmbWinHwnd <> 0 AndAlso dmbTxtHwnd = 0 Then
-            Dim rect, rect2 As Rectangle
+            Dim rect, windowRect As Rectangle
             api.GetChildWindowHandles(dmbWinHwnd)
             For i As Integer = 1 To UBound(api.ChildWindowHandles)
                 If api.GetClass(api.ChildWindowHandles(i)) = "ThunderRT6TextBox" AndAlso api.IsVisible(api.ChildWindowHandles(i)) Then
-                    rect2 = api.WindowRectangle(dmbWinHwnd)
+                    windowRect = api.WindowRectangle(dmbWinHwnd)
                     rect = api.WindowRectangle(api.ChildWindowHandles(i))
 
                     ' Makes the child's position relative to the window. For example, a child top
                     ' of 330 under a window top of 150 gives 180, which passes the test.
-                    rect = New Rectangle(rect.Left - rect2.Left, rect.Top - rect2.Top, rect.Width, rect.Height)
+                    rect = New Rectangle(rect.Left - windowRect.Left, rect.Top - windowRect.Top, rect.Width, rect.Height)
                     If rect.Top <= 200 Then
                         dmbTxtHwnd = api.ChildWindowHandles(i)
                         Exit For
@@ -117,14 +117,14 @@ Public Class frmMain
         End If
 
     End Sub
-    Private Sub SetCaptionText(ByVal lh As Integer, ByVal txt As String)
+    Private Sub SetCaptionText(ByVal windowHwnd As Integer, ByVal txt As String)
         ' Encoding must come first; the ANSI send carries single bytes only.
         txt = Unicode2HTML(txt)
 
         Call SendMessageLongStr(GetDMBCaptionTextBoxHwnd, _
           WM_SETTEXT, Len(txt) + 1, txt)
     End Sub
-    Private Function GetCaptionText(ByVal lh As Integer) As String
+    Private Function GetCaptionText(ByVal windowHwnd As Integer) As String
         Dim txt As String
 
         ' The buffer is sized from WM_GETTEXTLENGTH, and WM_GETTEXT is given one more for the
@@ -147,24 +147,24 @@ Public Class frmMain
         Dim n As Integer = InStr(txt, "&#")
         If n > 0 Then
             Do
-                Dim ee As Integer = 0
+                Dim semicolonPos As Integer = 0
                 For i As Integer = n + 2 To Len(txt)
-                    Dim tmp As String = Mid(txt, i, 1)
-                    If tmp = ";" Then
-                        ee = i
+                    Dim ch As String = Mid(txt, i, 1)
+                    If ch = ";" Then
+                        semicolonPos = i
                         Exit For
-                    ElseIf tmp < "0" Or tmp > "9" Then
+                    ElseIf ch < "0" Or ch > "9" Then
                         Exit For
                     End If
                 Next
-                If ee > 0 AndAlso Val(Mid(txt, n + 2, ee - n - 2)) <= 65535 Then
+                If semicolonPos > 0 AndAlso Val(Mid(txt, n + 2, semicolonPos - n - 2)) <= 65535 Then
                     ' A digit run beyond Integer range makes CInt throw, and codes above 65535
                     ' make ChrW throw.
-                    Dim code As Integer = CInt(Abs(Val(Mid(txt, n + 2, ee - n - 2))))
+                    Dim code As Integer = CInt(Abs(Val(Mid(txt, n + 2, semicolonPos - n - 2))))
                     If code > 255 Then
-                        txt = Strings.Left(txt, n - 1) & ChrW(code) & Mid(txt, ee + 1)
+                        txt = Strings.Left(txt, n - 1) & ChrW(code) & Mid(txt, semicolonPos + 1)
                     Else
-                        txt = Strings.Left(txt, n - 1) & Chr(code) & Mid(txt, ee + 1)
+                        txt = Strings.Left(txt, n - 1) & Chr(code) & Mid(txt, semicolonPos + 1)
                     End If
                 End If
                 ' The replacement is one character, so resuming at n + 1 skips nothing.
@@ -179,16 +179,16 @@ Public Class frmMain
     ''' </summary>
     Private Function Unicode2HTML(ByVal txt As String) As String
         Dim ch As String
-        Dim rs As String = ""
+        Dim result As String = ""
         For i As Integer = 1 To Len(txt)
             ch = Mid(txt, i, 1)
             If AscW(ch) > 255 Then
-                rs = rs & "&#" & AscW(ch) & ";"
+                result = result & "&#" & AscW(ch) & ";"
             Else
-                rs = rs & ch
+                result = result & ch
             End If
         Next
-        Return Replace(rs, vbNewLine, "<br>")
+        Return Replace(result, vbNewLine, "<br>")
     End Function
     ''' <summary>
     ''' Message pumping is needed while waiting, because monitorDMBSub blocks in Me.Invoke until the
