@@ -168,12 +168,12 @@ Public Class Win32API
     ''' handle is found there, so a covered corner gives False.
     ''' </summary>
     Public Function IsOnTop(ByVal hWnd As Integer) As Boolean
-        Dim api As POINTAPI
+        Dim corner As POINTAPI
         With WindowRectangle(hWnd)
-            api.x = .X + 5
-            api.y = .Y + 5
+            corner.x = .X + 5
+            corner.y = .Y + 5
         End With
-        Return apiWindowFromPoint(api) = hWnd
+        Return apiWindowFromPoint(corner) = hWnd
     End Function
 
 #End Region
