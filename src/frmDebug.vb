@@ -101,11 +101,11 @@ Public Class frmDebug
 
     Private Sub GetTextBoxes(ByVal parentWhnd As Integer)
         lbTextBoxes.Items.Clear()
-        api.GetChildWindowHandles(CInt(parentWhnd))
+        api.GetChildWindowHandles(parentWhnd)
 
         For x As Integer = 1 To UBound(api.ChildWindowHandles)
             If api.GetClass(api.ChildWindowHandles(x)) = "ThunderRT6TextBox" Then
-                Dim parentRect As Rectangle = api.WindowRectangle(CInt(parentWhnd))
+                Dim parentRect As Rectangle = api.WindowRectangle(parentWhnd)
                 Dim rect As Rectangle = api.WindowRectangle(api.ChildWindowHandles(x))
                 ' Makes the position parent-relative, e.g. a child at screen (300,150) in a parent
                 ' at (100,50) becomes (200,100).
